@@ -169,12 +169,12 @@ Partial Module toVB
             Return s3
         End If
 
-        ' Only the first %i becomes %s, but every %x does. The % sign is kept and only the letter
-        ' is replaced.
+        ' Every %i and every %x becomes %s. The % sign is kept and only the letter is replaced.
         k1 = InStr(1, LCase(s3), "%i")
-        If k1 > 0 Then
+        Do While k1 > 0
             s3 = Mid(s3, 1, k1) & "s" & (Mid(s3, k1 + 2, Len(s3) - (k1 + 1)))
-        End If
+            k1 = InStr(1, LCase(s3), "%i")
+        Loop
 
         Do
             k1 = InStr(1, LCase(s3), "%x")
@@ -231,7 +231,7 @@ Partial Module toVB
                     m2 = 1
                     Do
                         k3 = InStr(m2, s3, "%")
-                        If Mid(LCase(s3), k3 + 1, 1) <> "s" Then
+                        If k3 = 0 Or Mid(LCase(s3), k3 + 1, 1) <> "s" Then
                             k3 = k3 - 1
                             Exit Do
                         Else
@@ -318,7 +318,8 @@ Partial Module toVB
             s2 = s3
             k1 = InStr(1, LCase(s3), "%s")
             If k1 > 0 Then
-                k5 = 0
+                ' k5 is 1 when an odd number of double quotes before the %s puts it inside a literal.
+                k5 = (Len(Left(s2, k1)) - Len(Replace(Left(s2, k1), """", ""))) Mod 2
                 ' A line with more %s placeholders than operands fails instead of reading past sa.
                 If k3 > sa.Length - 1 Then
                     Return -999
@@ -326,8 +327,7 @@ Partial Module toVB
                 If k5 = 1 Then
                     s3 = Left(s2, k1 - 1) & """ + " & sa(k3) & " + """
                 Else
-                    ' Each %s is replaced bare. A %s still inside a literal stays inside it, so
-                    ' the quote splitting in ConvertNewLine is what leaves it outside.
+                    ' A %s that ConvertNewLine split out of its literal is replaced bare.
                     s3 = Left(s2, k1 - 1) & sa(k3)
                 End If
                 s3 = s3 & Right(s2, Len(s2) - k1 - 1)
@@ -378,7 +378,7 @@ Partial Module toVB
                         k1 = InStr(k3 + 1, s3, ")")
                         n1 = n1 + 1
                         ReDim Preserve sa(0 To n1)
-                        sa(n1) = "(" & Trim(Mid(s3, k3 + 1, k1 - k3)) & ").toString"
+                        sa(n1) = "(" & Trim(Mid(s3, k3 + 1, k1 - (k3 + 1))) & ").toString"
                         Exit Do
                     End If
                 Loop
@@ -440,29 +440,6 @@ Partial Module toVB
             End If
         Loop
 
-        If k3 > 0 And InStr(1, LCase(s3), ".write(") > 0 Then
-            Dim k7 As Integer
-            k7 = 0
-            For k4 = 1 To Len(s3)
-                If Mid(s3, k4, 1) = "(" Then
-                    k7 = k7 + 1
-                End If
-                If Mid(s3, k4, 1) = ")" Then
-                    k7 = k7 - 1
-                End If
-            Next
-            k7 = 0
-            ' Removes exactly one ")", the second one counted from the end. Scanning right to left
-            ' means the deletion does not shift positions not yet visited.
-            For k4 = Len(s3) To 1 Step -1
-                If Mid(s3, k4, 1) = ")" Then
-                    k7 = k7 + 1
-                    If k7 = 2 Then
-                        s3 = Mid(s3, 1, k4 - 1) & Mid(s3, k4 + 1, Len(s3) - k4)
-                    End If
-                End If
-            Next
-        End If
         Return s3
     End Function
 
