@@ -1,5 +1,3 @@
-Imports Xunit
-
 ''' <summary>
 ''' Each test calls ConvertCode as the window's Convert button does. They share one class because
 ''' the module's state is shared, so they must not run in parallel.
