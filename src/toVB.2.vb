@@ -21,7 +21,7 @@ Partial Module toVB
                 ' A \n directly after %s gets no closing quote unless a quote follows it. A \n
                 ' directly before %s gets no reopening quote. Either way the %s is handled by the
                 ' second loop.
-                If Mid(LCase(s3), k3 - 2, 2) <> "%s" Or Mid(LCase(s3), k3 + 2, 1) = """" Then
+                If k3 < 3 OrElse Mid(LCase(s3), k3 - 2, 2) <> "%s" Or Mid(LCase(s3), k3 + 2, 1) = """" Then
                     st1 = Left(s3, k3 - 1) & """ + vbNewLine + "
                 Else
                     st1 = Left(s3, k3 - 1) & " + vbNewLine + "
@@ -452,6 +452,7 @@ Partial Module toVB
         Dim k2 As Integer
         Dim ss As String
         Dim s3 As String
+        Dim s4 As String = ""
         Dim i1 As Integer
         Dim i2 As Integer
         Dim n1 As Integer = -1
@@ -463,6 +464,18 @@ Partial Module toVB
         If k1 > 0 And k2 > 0 And i1 > 0 Then
 
             ss = Trim(Mid(s3, i1 + 1, Len(s3) - i1))
+            ' The operand ends at a "," or ")" outside its own brackets, such as the end of an
+            ' enclosing call. s4 keeps that rest of the line and it is added back at the end.
+            k2 = 0
+            For k1 = 1 To Len(ss)
+                If Mid(ss, k1, 1) = "(" Then k2 = k2 + 1
+                If Mid(ss, k1, 1) = ")" Then k2 = k2 - 1
+                If k2 < 0 Or (k2 = 0 And Mid(ss, k1, 1) = ",") Then
+                    s4 = Mid(ss, k1)
+                    ss = RTrim(Left(ss, k1 - 1))
+                    Exit For
+                End If
+            Next
             i2 = 1
             Do
                 k1 = InStr(i2, LCase(s3), "%(")
@@ -474,7 +487,7 @@ Partial Module toVB
                 Else
                     ' "% " is looked up again because the inserted text has moved it.
                     i1 = InStr(1, LCase(s3), "% ")
-                    s3 = Mid(s3, 1, i1 - 1)
+                    s3 = Mid(s3, 1, i1 - 1) & s4
                     Exit Do
                 End If
             Loop

@@ -61,6 +61,8 @@ Public Class ConvertCodeTests
     <Fact>
     Public Sub NamedPlaceholdersIndexTheOperand()
         Assert.Equal("msg = ""Hi "" + info(""user"") + ""!""", ConvertCode("msg = ""Hi %(user)s!"" % info").TrimEnd())
+        ' Inside a call the operand ends at the call's ")", which stays after the concatenation.
+        Assert.Equal("foo(""Hi "" + info(""user"") + ""!"" )", ConvertCode("foo(""Hi %(user)s!"" % info)"))
     End Sub
 
     <Fact>
