@@ -59,7 +59,6 @@ Partial Module toVB
             End If
         Loop
 
-        ConvertNewLine = st1
         Return st1
     End Function
 
@@ -68,21 +67,17 @@ Partial Module toVB
     ''' character in place, so the string length never changes.
     ''' </summary>
     Private Function Convert34(s1 As String) As String
-        Dim s3 As String
         Dim ss As String
         Dim k1 As Integer
-        Dim i1 As Integer
         Dim n1 As Integer
         Dim k3 As Integer
         Dim k4 As Integer
-        s3 = s1
         ss = LTrim(s1)
         Dim st3 As String
         st3 = ss
 
         k1 = 1
-        ' i1 is never set, so only the Exit Do branches end this loop.
-        Do While i1 = 0
+        Do
             k1 = InStr(k1, LCase(ss), "'")
             If k1 > 0 Then
                 k4 = 0
@@ -132,7 +127,6 @@ Partial Module toVB
         ' indentation that LTrim removed.
         ss = Space(Len(s1) - Len(st3)) & ss
 
-        Convert34 = ss
         Return ss
     End Function
 
@@ -148,8 +142,6 @@ Partial Module toVB
         Dim s2 As String
         Dim s3 As String
         Dim k3 As Integer
-        Dim i1 As Integer
-        Dim i2 As Integer
         Dim k4 As Integer
         Dim k5 As Integer
         Dim m1 As Integer
@@ -409,7 +401,7 @@ Partial Module toVB
             End If
             If k1 > 0 Then
                 k2 = InStr(1, sa(k3), "(")
-                Dim ss4, ss5 As String
+                Dim ss4 As String
                 For k4 = Len(sa(k3)) To 1 Step -1
                     If Mid(sa(k3), k4, 1) = ")" Then
                         k0 = k4
@@ -455,8 +447,6 @@ Partial Module toVB
         Dim s4 As String = ""
         Dim i1 As Integer
         Dim i2 As Integer
-        Dim n1 As Integer = -1
-        Dim sa() As String
         s3 = s1
         k1 = InStr(1, LCase(s3), "%(")
         k2 = InStr(1, LCase(s3), ")s")
@@ -598,7 +588,6 @@ Partial Module toVB
     ''' </summary>
     Private Function Remark(st As String) As String
         Dim s2 As String
-        Dim s3 As String
         Dim k1 As Integer
         s2 = st
         k1 = InStr(1, s2, "#")
