@@ -132,7 +132,7 @@ Partial Module toVB
 
     ''' <summary>
     ''' Rewrites Python % formatting into concatenated .toString pieces. Failure is returned as
-    ''' "-999"; the integer -999 is converted to that string on return.
+    ''' "-999".
     ''' </summary>
     Private Function ConvertFormatting(s1 As String) As String
         Dim k0 As Integer
@@ -208,7 +208,7 @@ Partial Module toVB
                         n1 = n1 + 1
                         ReDim Preserve sa(0 To n1)
                         If k1 = 0 Then
-                            Return -999
+                            Return "-999"
                         End If
                         sa(n1) = "(" & Trim(Mid(s3, k3 + 1, k1 - (k3 + 1))) & ").toString"
                         Exit Do
@@ -295,7 +295,7 @@ Partial Module toVB
                         End If
                     Next
                     If k2 = 0 Then
-                        Return -999
+                        Return "-999"
                     Else
                         isFormat(1) = Mid(s3, k1, k2 - 1 - k1)
                         s3 = ""
@@ -314,7 +314,7 @@ Partial Module toVB
                 k5 = (Len(Left(s2, k1)) - Len(Replace(Left(s2, k1), """", ""))) Mod 2
                 ' A line with more %s placeholders than operands fails instead of reading past sa.
                 If k3 > sa.Length - 1 Then
-                    Return -999
+                    Return "-999"
                 End If
                 If k5 = 1 Then
                     s3 = Left(s2, k1 - 1) & """ + " & sa(k3) & " + """
