@@ -279,9 +279,9 @@ Partial Module toVB
                     ' check for text followed by an equals
                     ' example:  lFileCount = "%s" % (dFileDate)
                     k2 = InStr(1, LCase(s3), "=")
-                    ' With no "%" operator to cut at, the right side of "=" goes to isFormat(0)
-                    ' and the assigned name to isFormat(1), and an empty line is returned.
-                    isFormat(0) = Trim(Mid(s3, k2 + 1, Len(s3) - k2))
+                    ' With no "%" operator to cut at, the right side of "=" goes to storedFormat(0)
+                    ' and the assigned name to storedFormat(1), and an empty line is returned.
+                    storedFormat(0) = Trim(Mid(s3, k2 + 1, Len(s3) - k2))
                     k1 = 1
                     ' The scan starts two characters before "=", assuming a single space before
                     ' it. For "n = v" this gives k1 = 1 and the name "n".
@@ -297,7 +297,7 @@ Partial Module toVB
                     If k2 = 0 Then
                         Return "-999"
                     Else
-                        isFormat(1) = Mid(s3, k1, k2 - 1 - k1)
+                        storedFormat(1) = Mid(s3, k1, k2 - 1 - k1)
                         s3 = ""
                     End If
                     Return s3

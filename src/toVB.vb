@@ -2,9 +2,9 @@ Partial Module toVB
     Dim numBrackets As Integer
     Dim isBracket As Integer
     ''' <summary>
-    ''' Upper bound 1 gives two elements, indices 0 and 1.
+    ''' (0) is a format string that ConvertFormatting saw assigned to a name, and (1) is that name.
     ''' </summary>
-    Dim isFormat(1) As String
+    Dim storedFormat(1) As String
     Dim isRawString As Boolean
 
     ''' <summary>
@@ -18,13 +18,13 @@ Partial Module toVB
         Dim st1 As String
         Dim s3 As String
         numBrackets = 0
-        ReDim isFormat(1)
+        ReDim storedFormat(1)
         For k1 As Integer = 0 To UBound(sa)
             st1 = sa(k1)
             ' A format string stored by ConvertFormatting takes the place of its name wherever % is
             ' applied to that name (not to a longer name, nor to the s of a %s).
-            If isFormat(1) <> "" Then
-                st1 = Regex.Replace(st1, "(?<![\w%])" & Regex.Escape(isFormat(1)) & "(?=\s*%)", Function(m) isFormat(0))
+            If storedFormat(1) <> "" Then
+                st1 = Regex.Replace(st1, "(?<![\w%])" & Regex.Escape(storedFormat(1)) & "(?=\s*%)", Function(m) storedFormat(0))
             End If
             ' An r or R directly before a quote, not ending a longer name, opens a raw string.
             isRawString = Regex.IsMatch(st1, "(?<!\w)[rR][""']")
