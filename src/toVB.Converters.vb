@@ -598,7 +598,4 @@ Partial Module toVB
         End If
     End Function
 
-    Public Sub test()
-    End Sub
-
 End Module

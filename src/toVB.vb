@@ -1,6 +1,5 @@
 Partial Module toVB
     Dim numBrackets As Integer
-    Dim isBracket As Integer
     ''' <summary>
     ''' (0) is a format string that ConvertFormatting saw assigned to a name, and (1) is that name.
     ''' </summary>
