@@ -473,7 +473,7 @@ Partial Module toVB
                 If k1 > 0 And k2 > 0 Then
                     ' Each pass removes one "%(" and one ")s", so the loop ends once none are
                     ' left.
-                    s3 = Mid(s3, 1, k1 - 1) & "" & Chr(34) & " + " & ss & "(" & Chr(34) & Mid(s3, k1 + 2, k2 - k1 - 2) & Chr(34) & ")" & " + " & Chr(34) & Mid(s3, k2 + 2, Len(s3) - (k2 + 1))
+                    s3 = Mid(s3, 1, k1 - 1) & Chr(34) & " + " & ss & "(" & Chr(34) & Mid(s3, k1 + 2, k2 - k1 - 2) & Chr(34) & ")" & " + " & Chr(34) & Mid(s3, k2 + 2, Len(s3) - (k2 + 1))
                 Else
                     ' "% " is looked up again because the inserted text has moved it.
                     i1 = InStr(1, LCase(s3), "% ")
@@ -496,7 +496,6 @@ Partial Module toVB
         Dim ss As String
         Dim i1 As Integer
         Dim i2 As Integer
-        Dim k2 As Integer
         Dim k3 As Integer
         Dim i3 As Integer
         Dim k5 As Integer
@@ -565,13 +564,11 @@ Partial Module toVB
                 i3 = Val(Mid(s3, k1 + 1, k3 - 1 - k1))
                 ' s1 = "abc {0}, {1} and {0} more text".FormatString( "This is some ", "text")
                 ' change to: s3 = "abc" + "This is some" + ", " + "text" + " and " + "This is some" + " more text"
-                k2 = 0
                 s3 = Left(s2, k1 - 1) & """ + " & sa(i3) & " + """
                 ' Exactly three characters are dropped, so only single-digit indexes like {0} to
                 ' {9} are replaced cleanly.
                 s3 = s3 & Right(s2, Len(s2) - k1 - 2)
                 i2 = i2 + 1
-                k2 = 1
             Else
                 If i2 > 0 Then
                     s3 = s3 & ss
